@@ -1,4 +1,3 @@
-
 ' Runs frmReadData_OPER's jobs against a folder of readers that each test writes for the driver stand-in.
 Public Class frmReadData_OPERTests
     Implements IDisposable
