@@ -64,11 +64,12 @@ short List_Reader(char *list, int *err_code)
 
 short Open_Reader(const char *name, int *card_type, int *err_code)
 {
-    char path[4096], *text;
-    snprintf(path, sizeof path, "%s/%s", getenv("SMC_READERS") ? getenv("SMC_READERS") : "", name);
-    if (!*name || !getenv("SMC_READERS") || !is_dir(path)) return fail(err_code, ERR_NO_READER);
-    snprintf(reader, sizeof reader, "%s/card_type", path);
-    if (read_file(reader, &text) < 0) { reader[0] = 0; return fail(err_code, ERR_NO_CARD); }
+    const char *folder = getenv("SMC_READERS");
+    char path[4096], file[4200], *text;
+    snprintf(path, sizeof path, "%s/%s", folder ? folder : "", name);
+    if (!*name || !folder || !is_dir(path)) return fail(err_code, ERR_NO_READER);
+    snprintf(file, sizeof file, "%s/card_type", path);
+    if (read_file(file, &text) < 0) return fail(err_code, ERR_NO_CARD);
     *card_type = atoi(text);
     free(text);
     strcpy(reader, path);
