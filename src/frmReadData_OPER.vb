@@ -106,7 +106,7 @@ Friend Class frmReadData_OPER
         rc = GetCardInfo(version, raw_data, appID, doSerial, cardServiceVersion, status)
 
         If rc <> DRV_OK Then
-            error_text("Open_Reader", rc, err_code)
+            error_text("Open_Reader", rc, status)
             Exit Sub
         Else
 
@@ -269,19 +269,18 @@ Friend Class frmReadData_OPER
 
         OutPutLine1("<-READ DATA->")
 
-        If Trim(txtBlockID.Text) = "" Then
+        If Not IsNumeric(Trim(txtBlockID.Text)) Then
             MsgBox("Input block id")
             Exit Sub
         End If
-        If Trim(txtOffset.Text) = "" Then
+        If Not IsNumeric(Trim(txtOffset.Text)) Then
             MsgBox("Input offset")
             Exit Sub
         End If
-        If Trim(txtDataSize.Text) = "" Then
+        If Not IsNumeric(Trim(txtDataSize.Text)) Then
             MsgBox("Input data size")
             Exit Sub
         End If
-        ' The blank checks above do not catch non-numeric text, and CInt throws on it.
         tag_no = CInt(Trim(txtBlockID.Text))
         no = CInt(Trim(txtOffset.Text))
         tag_data = CInt(Trim(txtDataSize.Text))

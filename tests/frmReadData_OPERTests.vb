@@ -121,7 +121,7 @@ Public Class frmReadData_OPERTests
     End Sub
 
     <Fact>
-    Public Sub ReadDataReadsTheBlockAndRefusesABlankFieldOrAReadPastTheEnd()
+    Public Sub ReadDataReadsTheBlockAndRefusesABlankOrNonNumericFieldOrAReadPastTheEnd()
         WriteCard("Reader A")
         SelectApplet()
         form.txtBlockID.Text = "0"
@@ -129,8 +129,12 @@ Public Class frmReadData_OPERTests
         form.txtDataSize.Text = ""
         form.cmdRead.PerformClick()
         Assert.Equal(2, boxesClosed)
-        Assert.DoesNotContain("block id=", form.txtOut.Text)
         form.txtDataSize.Text = "100"
+        form.txtBlockID.Text = "abc"
+        form.cmdRead.PerformClick()
+        Assert.Equal(3, boxesClosed)
+        Assert.DoesNotContain("block id=", form.txtOut.Text)
+        form.txtBlockID.Text = "0"
         form.cmdRead.PerformClick()
         Assert.Equal("นางสาว ทดสอบ ระบบ", form.txtData1.Text)
         form.txtOffset.Text = "5600"
