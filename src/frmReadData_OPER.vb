@@ -54,7 +54,6 @@ Friend Class frmReadData_OPER
     Private Sub cmdListReader_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdListReader.Click
         Dim len_ As Integer
         Dim obj_len As Object
-        Dim buf As String
         Dim i As Short
         Dim reader_ As String
         Dim reader_len As Short
@@ -86,12 +85,8 @@ Friend Class frmReadData_OPER
         cmdOpenReader.Enabled = True
     End Sub
     Sub GetCard_CID()
-        Dim no As Integer
-        Dim tag_no As Integer
-        Dim tag_data As Integer
-        Dim buff As String
-        Dim raw_data, data1_ As String
-        Dim version, doSerial, image, cardServiceVersion, appID As String
+        Dim raw_data As String
+        Dim version, doSerial, cardServiceVersion, appID As String
         version = Space(20)
         raw_data = Space(20)
         appID = Space(20)
@@ -163,7 +158,6 @@ Friend Class frmReadData_OPER
     Private Sub cmdSetReqFP_Click()
         Dim rc As Short
         Dim err_code As Integer
-        Dim buf As String
         Dim option_ As Integer
         Dim Option1, Option2, Option3 As Object
         Dim chbRequiredFP1, chbRequiredFP2 As Object
@@ -192,7 +186,6 @@ Friend Class frmReadData_OPER
 
     Private Sub cmdVerifyPIN1_Click()
         Dim remain_count As Integer
-        Dim buf As String
 
         OutPutLine1("<-VERIFY PIN 1->")
         rc = Verify_PIN(m_card_type, 0, m_share_data, remain_count, err_code)
@@ -219,7 +212,6 @@ Friend Class frmReadData_OPER
 
     Private Sub cmdSelectApplet_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdSelectApplet.Click
         Dim buf, aid As String
-        Dim apid As Object
         OutPutLine1("<-SELECT APPLET->")
         buf = Space(100)
         aid = Space(40)
@@ -264,7 +256,6 @@ Friend Class frmReadData_OPER
         Dim no As Integer
         Dim tag_no As Integer
         Dim tag_data As Integer
-        Dim buff As String
         Dim raw_data As String
 
         OutPutLine1("<-READ DATA->")
@@ -347,7 +338,6 @@ Friend Class frmReadData_OPER
         Dim no As Integer
         Dim tag_no As Integer
         Dim tag_data As Integer
-        Dim buff As String
 
         Dim raw_data As String
 
@@ -356,8 +346,6 @@ Friend Class frmReadData_OPER
         Dim obj_len As Object
         Dim reader_ As String
         Dim reader_len As Short
-        Dim card_service_version_len As Integer
-        Dim idCard_len As Integer
 
         OutPutLine1("<-LIST READER->")
 
