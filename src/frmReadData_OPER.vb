@@ -413,11 +413,11 @@ Friend Class frmReadData_OPER
         Button1.Enabled = True
         '-----------------------------
         '---------CID --------------
-        tag_no = CInt("0")
+        tag_no = 0
         ' The reads are laid out back to back in block 0. The ID is at 4 + 13 = 17, where the name
         ' starts, and the version ends at 217 + 8 = 225, where sex starts.
-        no = CInt("4")
-        tag_data = CInt("13")
+        no = 4
+        tag_data = 13
 
         ' The buffer gets 16 spare characters beyond the requested size, for example 13 + 16 = 29.
         ' Trim then strips the unused padding.
@@ -434,9 +434,9 @@ Friend Class frmReadData_OPER
 
 
         '------------- fname lname-------------
-        tag_no = CInt("0")
-        no = CInt("17")
-        tag_data = CInt("100")
+        tag_no = 0
+        no = 17
+        tag_data = 100
 
         raw_data = Space(tag_data + 16)
         rc = Read_Data(m_card_type, tag_no, no, tag_data, raw_data, err_code)
@@ -451,9 +451,9 @@ Friend Class frmReadData_OPER
 
         '----------------------------------
         '-------------card service version-------------
-        tag_no = CInt("0")
-        no = CInt("217")
-        tag_data = CInt("8")
+        tag_no = 0
+        no = 217
+        tag_data = 8
 
         raw_data = Space(tag_data + 16)
         rc = Read_Data(m_card_type, tag_no, no, tag_data, raw_data, err_code)
@@ -466,9 +466,9 @@ Friend Class frmReadData_OPER
         cmdOpenReader.Enabled = True
         '---------------end card service version-----------------
         '------------------sex--------------------------------------
-        tag_no = CInt("0")
-        no = CInt("225")
-        tag_data = CInt("1")
+        tag_no = 0
+        no = 225
+        tag_data = 1
 
         raw_data = Space(tag_data + 16)
         rc = Read_Data(m_card_type, tag_no, no, tag_data, raw_data, err_code)
@@ -493,9 +493,9 @@ Friend Class frmReadData_OPER
         '---------------------end sex-----------------------------
 
         '------------------stucture id------------------------------
-        tag_no = CInt("0")
-        no = CInt("5497")
-        tag_data = CInt("160")
+        tag_no = 0
+        no = 5497
+        tag_data = 160
 
 
         raw_data = Space(tag_data + 16)
