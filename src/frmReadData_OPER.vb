@@ -253,9 +253,9 @@ Friend Class frmReadData_OPER
 
 
     Private Sub cmdRead_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdRead.Click
-        Dim no As Integer
+        Dim offset As Integer
         Dim tag_no As Integer
-        Dim tag_data As Integer
+        Dim data_size As Integer
         Dim raw_data As String
 
         OutPutLine1("<-READ DATA->")
@@ -273,13 +273,13 @@ Friend Class frmReadData_OPER
             Exit Sub
         End If
         tag_no = CInt(Trim(txtBlockID.Text))
-        no = CInt(Trim(txtOffset.Text))
-        tag_data = CInt(Trim(txtDataSize.Text))
+        offset = CInt(Trim(txtOffset.Text))
+        data_size = CInt(Trim(txtDataSize.Text))
 
-        OutPutLine2("  block id=" & Trim(tag_no) & ", offset=" & Trim(no) & ", size" & Trim(tag_data))
-        ' Spare capacity beyond tag_data. The result is trimmed before display.
-        raw_data = Space(tag_data + 16)
-        rc = Read_Data(m_card_type, tag_no, no, tag_data, raw_data, err_code)
+        OutPutLine2("  block id=" & Trim(tag_no) & ", offset=" & Trim(offset) & ", size" & Trim(data_size))
+        ' Spare capacity beyond data_size. The result is trimmed before display.
+        raw_data = Space(data_size + 16)
+        rc = Read_Data(m_card_type, tag_no, offset, data_size, raw_data, err_code)
         If rc <> DRV_OK Then
             error_text("  Read_Data()", rc, err_code)
             Exit Sub
@@ -335,9 +335,9 @@ Friend Class frmReadData_OPER
         Dim card_service_version As String
 
 
-        Dim no As Integer
+        Dim offset As Integer
         Dim tag_no As Integer
-        Dim tag_data As Integer
+        Dim data_size As Integer
 
         Dim raw_data As String
 
@@ -416,13 +416,13 @@ Friend Class frmReadData_OPER
         tag_no = 0
         ' The reads are laid out back to back in block 0. The ID is at 4 + 13 = 17, where the name
         ' starts, and the version ends at 217 + 8 = 225, where sex starts.
-        no = 4
-        tag_data = 13
+        offset = 4
+        data_size = 13
 
         ' The buffer gets 16 spare characters beyond the requested size, for example 13 + 16 = 29.
         ' Trim then strips the unused padding.
-        raw_data = Space(tag_data + 16)
-        rc = Read_Data(m_card_type, tag_no, no, tag_data, raw_data, err_code)
+        raw_data = Space(data_size + 16)
+        rc = Read_Data(m_card_type, tag_no, offset, data_size, raw_data, err_code)
         ' Any failed read exits at once, so the file is written only when all five reads succeed.
         If rc <> DRV_OK Then
             error_text("  Read_Data()", rc, err_code)
@@ -435,11 +435,11 @@ Friend Class frmReadData_OPER
 
         '------------- fname lname-------------
         tag_no = 0
-        no = 17
-        tag_data = 100
+        offset = 17
+        data_size = 100
 
-        raw_data = Space(tag_data + 16)
-        rc = Read_Data(m_card_type, tag_no, no, tag_data, raw_data, err_code)
+        raw_data = Space(data_size + 16)
+        rc = Read_Data(m_card_type, tag_no, offset, data_size, raw_data, err_code)
         If rc <> DRV_OK Then
             error_text("  Read_Data()", rc, err_code)
             Exit Sub
@@ -452,11 +452,11 @@ Friend Class frmReadData_OPER
         '----------------------------------
         '-------------card service version-------------
         tag_no = 0
-        no = 217
-        tag_data = 8
+        offset = 217
+        data_size = 8
 
-        raw_data = Space(tag_data + 16)
-        rc = Read_Data(m_card_type, tag_no, no, tag_data, raw_data, err_code)
+        raw_data = Space(data_size + 16)
+        rc = Read_Data(m_card_type, tag_no, offset, data_size, raw_data, err_code)
         If rc <> DRV_OK Then
             error_text("  Read_Data()", rc, err_code)
             Exit Sub
@@ -467,11 +467,11 @@ Friend Class frmReadData_OPER
         '---------------end card service version-----------------
         '------------------sex--------------------------------------
         tag_no = 0
-        no = 225
-        tag_data = 1
+        offset = 225
+        data_size = 1
 
-        raw_data = Space(tag_data + 16)
-        rc = Read_Data(m_card_type, tag_no, no, tag_data, raw_data, err_code)
+        raw_data = Space(data_size + 16)
+        rc = Read_Data(m_card_type, tag_no, offset, data_size, raw_data, err_code)
         If rc <> DRV_OK Then
             error_text("  Read_Data()", rc, err_code)
             Exit Sub
@@ -494,12 +494,12 @@ Friend Class frmReadData_OPER
 
         '------------------stucture id------------------------------
         tag_no = 0
-        no = 5497
-        tag_data = 160
+        offset = 5497
+        data_size = 160
 
 
-        raw_data = Space(tag_data + 16)
-        rc = Read_Data(m_card_type, tag_no, no, tag_data, raw_data, err_code)
+        raw_data = Space(data_size + 16)
+        rc = Read_Data(m_card_type, tag_no, offset, data_size, raw_data, err_code)
         If rc <> DRV_OK Then
             error_text("  Read_Data()", rc, err_code)
             Exit Sub
